@@ -52,6 +52,7 @@ Public Class cls_BlinkStick
         ' FromIdAsync gives Nothing when the device cannot be opened for read and write, which
         ' becomes False.
         If device IsNot Nothing Then
+            device.Dispose()
             Return True
         End If
         Return False

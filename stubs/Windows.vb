@@ -176,6 +176,7 @@ End Namespace
 
 Namespace Windows.Devices.HumanInterfaceDevice
     Public Class HidDevice
+        Implements IDisposable
         Private ReadOnly Stream As FileStream
 
         Private Sub New(stream As FileStream)
@@ -197,5 +198,9 @@ Namespace Windows.Devices.HumanInterfaceDevice
                 Return Task.FromResult(Of HidDevice)(Nothing)
             End Try
         End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Stream.Dispose()
+        End Sub
     End Class
 End Namespace
