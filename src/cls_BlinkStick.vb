@@ -57,8 +57,7 @@ Public Class cls_BlinkStick
         End If
         Return False
     End Function
-    Public async Function OpenDeviceAsync(DeviceID As String) as task(Of Boolean)
-        dim TMP = await OpenDeviceAsyncINTERN(deviceID)
-        Return TMP
-    End function
+    Public Async Function OpenDeviceAsync(DeviceID As String) As Task(Of Boolean)
+        Return Await OpenDeviceAsyncINTERN(DeviceID)
+    End Function
 End Class
